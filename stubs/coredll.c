@@ -180,3 +180,19 @@ void *GetForegroundWindow(void)
 {
     return (void *)1;
 }
+
+/* Mono hands the StringBuilder over as a UTF-8 buffer, so the text is copied as it is, up to its
+   NUL, cbMultiByte bytes or cchWideChar - 1 characters; gives the count written with the NUL. */
+int MultiByteToWideChar(uint32_t code_page, uint32_t flags, const char *text, int bytes,
+                        char *wide, int chars)
+{
+    int n = 0;
+    (void)code_page, (void)flags;
+    if (chars <= 0)
+        return 0;
+    while ((bytes < 0 || n < bytes) && text[n] && n < chars - 1)
+        n++;
+    memcpy(wide, text, n);
+    wide[n] = 0;
+    return n + 1;
+}
