@@ -16,6 +16,11 @@ namespace Calib
                 {
                     iResult = dllApi.SysWaitForEvent(Event, EventName, Timeout);
                 }
+                catch (System.Threading.ThreadAbortException)
+                {
+                    // A form ends its waiting thread with Abort: that is no failure to show.
+                    throw;
+                }
                 catch (Exception e)
                 {
                     MessageBox.Show(e.ToString(), "Info SysWaitForEvent()");
