@@ -116,6 +116,25 @@ Public Class FormsTests
     End Sub
 
     <Fact>
+    Public Sub PrintOutTellsWhenAnotherProgramHoldsTheScanner()
+        Dim holder As Process = Process.Start("flock", "-o " & Path.Combine(Path.GetTempPath(), "OBReadLib.lock") & " sleep 10")
+        Try
+            Thread.Sleep(500)
+            WithMenu(Sub()
+                         Dim printOut As Form1 = Click(Of Form1)(menu.Button1)
+                         Dim box As Form = WaitFor(Function() OnUi(Function() Application.OpenForms.Cast(Of Form)().FirstOrDefault( _
+                             Function(f) f.Visible AndAlso f.Text = printOut.Text AndAlso f IsNot printOut AndAlso f IsNot menu)), "message")
+                         Scan("IGNORED")
+                         Dismiss(box)
+                         Dismiss(printOut)
+                         Assert.Equal("", OnUi(Function() printOut.txtTextBox.Text))
+                     End Sub)
+        Finally
+            holder.Kill()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ReadCardsShowsEachReadAndPrintsNothing()
         WithMenu(Sub()
                      Dim readCards As Form2 = Click(Of Form2)(menu.Button2)
