@@ -67,8 +67,8 @@ static BTST_DEVICEINFO in_range[MAX_DEVICES];  /* with their profiles, as the de
 static int in_range_count, found_count, serviced[MAX_DEVICES];
 static BTST_DEVICEINFO registry[MAX_REGISTERED];
 static int registry_count;
-static BTST_DEVICEINFO selected[PORTS], trusted[PORTS], defaults[PORTS];
-static int is_selected[PORTS], is_trusted[PORTS], has_default[PORTS];
+static BTST_DEVICEINFO selected[PORTS], defaults[PORTS];
+static int is_selected[PORTS], has_default[PORTS];
 static char passkey[17];
 static int wake_on, sr_mode, fast_connection, afh_mode, pan_status, headset_server, sound_path;
 static int speaker_gain = 8, microphone_gain = 8;
@@ -323,13 +323,15 @@ int BTSelectDevice(const void *info, const char *port)
     return keep_for_port(selected, is_selected, info, port);
 }
 
-/* Trusting a device pairs with it, which needs a pass key. */
+/* Trusting a device pairs with it, which needs a pass key; nothing reads the trust back. */
 int BTTrustDevice(const void *info, const char *port)
 {
     NEED_STACK();
+    if (port_index(port) < 0)
+        return fail(BTERR_INVALID_PORT);
     if (!is_null(info) && passkey[0] == 0)
         return fail(BTERR_PASSKEY_SETTING);
-    return keep_for_port(trusted, is_trusted, info, port);
+    return BTERR_SUCCESS;
 }
 
 int BTSetDefaultDevice(const void *info, const char *port)
