@@ -461,13 +461,13 @@ int BTSetHeadsetGain(int speaker, int microphone)
     return BTERR_SUCCESS;
 }
 
-/* Mono hands the folder over as a copy of the caller's string: what is written here stays here. */
-int BTGetOBEXFolder(char *folder, int length)
+/* Fills the caller's string in place with 2-byte characters, as the wrapper passes it. */
+int BTGetOBEXFolder(uint16_t *folder, int length)
 {
     NEED_STACK();
     if (length <= 0)
         return fail(BTERR_INVALID_PARAMETER);
-    snprintf(folder, length, "%s", obex_folder);
+    widen(folder, obex_folder, length);
     return BTERR_SUCCESS;
 }
 

@@ -2355,7 +2355,7 @@ namespace Calib
             [DllImport("BluetoothLib.dll")]
             public extern static int BTSetHeadsetServerStatus(int ServerStatus);
 
-            [DllImport("BluetoothLib.dll")]
+            [DllImport("BluetoothLib.dll", CharSet = CharSet.Unicode)]
             public extern static int BTGetOBEXFolder(string FolderName, int FolderLength);
 
             [DllImport("BluetoothLib.dll")]

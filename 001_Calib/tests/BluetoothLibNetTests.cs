@@ -186,7 +186,9 @@ namespace Calib.Tests
             Assert.Equal(Def.BTERR_SUCCESS, Api.BTGetHeadsetGain(ref a, ref b));
             Assert.Equal(new[] { 15, 0 }, new[] { a, b });
             Assert.Equal(Def.BTERR_SUCCESS, Api.BTSetOBEXFolder("/inbox"));
-            Assert.Equal(Def.BTERR_SUCCESS, Api.BTGetOBEXFolder(new string(' ', 2 * Def.BTDEF_NAME_LENGTH), 2 * Def.BTDEF_NAME_LENGTH));
+            string folder = new string(' ', 2 * Def.BTDEF_NAME_LENGTH);
+            Assert.Equal(Def.BTERR_SUCCESS, Api.BTGetOBEXFolder(folder, folder.Length));
+            Assert.Equal("/inbox", folder.TrimEnd('\0'));
         }
 
         [Fact]
