@@ -83,7 +83,8 @@ static int fail(int error)
     return error;
 }
 
-#define NEED_STACK() do { if (!initialized) return fail(BTERR_LIB_INIT); } while (0)
+/* Each call starts with no error; a failing one keeps its own through fail(). */
+#define NEED_STACK() do { last_error = BTERR_SUCCESS; if (!initialized) return fail(BTERR_LIB_INIT); } while (0)
 
 static void widen(uint16_t *to, const char *from, int size)
 {
@@ -184,14 +185,14 @@ int BTInitialize(void)
     if (!initialized)
         local = registered;
     initialized = 1;
-    return BTERR_SUCCESS;
+    return last_error = BTERR_SUCCESS;
 }
 
 int BTDeInitialize(void)
 {
     initialized = 0;
     connections = 0;
-    return BTERR_SUCCESS;
+    return last_error = BTERR_SUCCESS;
 }
 
 int BTWaitForBtReady(void)
@@ -203,7 +204,7 @@ int BTWaitForBtReady(void)
 int BTGetLibraryStatus(int *status)
 {
     *status = initialized ? BTSTATUS_INITIALIZED : BTSTATUS_NOT_INITIALIZED;
-    return BTERR_SUCCESS;
+    return last_error = BTERR_SUCCESS;
 }
 
 int BTGetLastError(void)

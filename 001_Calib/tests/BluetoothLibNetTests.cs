@@ -60,6 +60,9 @@ namespace Calib.Tests
             int handle = 0;
             Assert.Equal(Def.BTERR_LIB_INIT, Api.BTGetDeviceHandle(ref handle, Printer));
             Assert.Equal(Def.BTERR_LIB_INIT, Api.BTGetLastError());
+            Assert.Equal(Def.BTERR_SUCCESS, Api.BTInitialize());
+            Assert.Equal(Def.BTERR_SUCCESS, Api.BTGetDeviceHandle(ref handle, Printer));
+            Assert.Equal(Def.BTERR_SUCCESS, Api.BTGetLastError());
         }
 
         [Fact]
