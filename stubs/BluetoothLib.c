@@ -462,7 +462,7 @@ int BTSetHeadsetGain(int speaker, int microphone)
     return BTERR_SUCCESS;
 }
 
-/* Fills the caller's string in place with 2-byte characters, as the wrapper passes it. */
+/* Fills the caller's buffer with 2-byte characters, as the wrapper passes it. */
 int BTGetOBEXFolder(uint16_t *folder, int length)
 {
     NEED_STACK();

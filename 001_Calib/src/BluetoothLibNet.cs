@@ -733,6 +733,7 @@ namespace Calib
                 catch (Exception e)
                 {
                     MessageBox.Show(e.ToString(), "Info BTInitialize()");
+                    iResult = Def.BTERR_DRIVER;
                 }
                 return iResult;
             }
@@ -1932,7 +1933,7 @@ namespace Calib
             //  FolderLength - Array length of return folder path. Must have a length of at least Def.BTDEF_NAME_SIZE *2.
             //Return: If the function succeeds, the return value is BTERR_SUCCESS.
             //Otherwise, the return value may be one of the following error values.
-            public static int BTGetOBEXFolder(string FolderName, int FolderLength)
+            public static int BTGetOBEXFolder(StringBuilder FolderName, int FolderLength)
             {
                 int iResult = 0;
                 try
@@ -2356,7 +2357,7 @@ namespace Calib
             public extern static int BTSetHeadsetServerStatus(int ServerStatus);
 
             [DllImport("BluetoothLib.dll", CharSet = CharSet.Unicode)]
-            public extern static int BTGetOBEXFolder(string FolderName, int FolderLength);
+            public extern static int BTGetOBEXFolder(StringBuilder FolderName, int FolderLength);
 
             [DllImport("BluetoothLib.dll")]
             public extern static int BTSetOBEXFolder(string FolderName);

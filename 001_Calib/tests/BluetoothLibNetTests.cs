@@ -189,9 +189,9 @@ namespace Calib.Tests
             Assert.Equal(Def.BTERR_SUCCESS, Api.BTGetHeadsetGain(ref a, ref b));
             Assert.Equal(new[] { 15, 0 }, new[] { a, b });
             Assert.Equal(Def.BTERR_SUCCESS, Api.BTSetOBEXFolder("/inbox"));
-            string folder = new string(' ', 2 * Def.BTDEF_NAME_LENGTH);
-            Assert.Equal(Def.BTERR_SUCCESS, Api.BTGetOBEXFolder(folder, folder.Length));
-            Assert.Equal("/inbox", folder.TrimEnd('\0'));
+            StringBuilder folder = new StringBuilder(2 * Def.BTDEF_NAME_LENGTH);
+            Assert.Equal(Def.BTERR_SUCCESS, Api.BTGetOBEXFolder(folder, folder.Capacity));
+            Assert.Equal("/inbox", folder.ToString());
         }
 
         [Fact]
