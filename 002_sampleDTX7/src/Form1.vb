@@ -79,11 +79,10 @@ Public Class Form1
                 ' ASCII turns any byte above 127 into "?".
                 txtTextBox.Text = encoding.GetString(cBuffer, 0, read)
             End If
-            ' When Length is 0, the text box keeps its previous text, and that text is printed
-            ' again.
+            ' When Length is 0, nothing was read, so nothing is printed.
             OBReadLibNet.Api.OBRClearBuff()
             'Bluetoothプリンタにデータを書き込む
-            WriteBarCodeData()
+            If Length <> 0 Then WriteBarCodeData()
         End If
     End Sub
 
@@ -113,7 +112,7 @@ Public Class Form1
             '通信タイムアウト設定
             CommTimeout.ReadIntervalTimeout = 0 '通信割り込み間の最大時間を０に設定
             CommTimeout.ReadTotalTimeoutMultiplier = 0 '１バイトあたりの時間
-            CommTimeout.WriteTotalTimeoutConstant = RecvTime '定数
+            CommTimeout.ReadTotalTimeoutConstant = RecvTime '定数
             CommTimeout.WriteTotalTimeoutMultiplier = 0 '１バイトあたりの時間に対するマルチプライヤー設定
             CommTimeout.WriteTotalTimeoutConstant = SendTime '定数
             SetCommTimeouts(hPort, CommTimeout)
@@ -165,10 +164,12 @@ Public Class Form1
         txtStatus.Text = "set passkey..."
         System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
         iRetValue = BluetoothLibNet.Api.BTSetPassKey("1000")
+        System.Windows.Forms.Cursor.Current = Cursors.Default
         If iRetValue <> 0 Then
             'パスキーセットに失敗したのでエラーメッセージを表示する関数を呼び出す
             txtStatus.Text = ""
             MessageBox.Show("PassKey Error", "Error")
+            BluetoothLibNet.Api.BTDeInitialize()
             Return
         End If
 
@@ -200,6 +201,7 @@ Public Class Form1
             'ポートオープン失敗
             txtStatus.Text = ""
             MessageBox.Show("BT Open Error", "Error")
+            BluetoothLibNet.Api.BTDeInitialize()
             Return
         End If
         txtStatus.Text = "write dummy data..."
@@ -209,7 +211,7 @@ Public Class Form1
         For i = 0 To 75
             txtStatus.Text = "wait for answer..." + i.ToString
             GetCommModemStatus(hPort, Status)
-            If (Status And 192) = 1 Then
+            If (Status And 192) <> 0 Then
                 Exit For
             End If
         Next
