@@ -536,9 +536,9 @@ namespace USICF
 		/// <returns>trueならば正常終了、falseなら失敗</returns>
 		public bool SaveImage(string fileName, int compressionRatio)
 		{
-			if (fileName.EndsWith(".bmp") ||
-				fileName.EndsWith(".jpg") || fileName.EndsWith(".jpeg") ||
-				fileName.EndsWith(".tif") || fileName.EndsWith(".tiff"))
+			if (fileName.ToLowerInvariant().EndsWith(".bmp") ||
+				fileName.ToLowerInvariant().EndsWith(".jpg") || fileName.ToLowerInvariant().EndsWith(".jpeg") ||
+				fileName.ToLowerInvariant().EndsWith(".tif") || fileName.ToLowerInvariant().EndsWith(".tiff"))
 			{
 				if (USI_SaveImageToFile(fileName, compressionRatio) != 0)
 					return true;
