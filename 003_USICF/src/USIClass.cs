@@ -536,9 +536,10 @@ namespace USICF
 		/// <returns>trueならば正常終了、falseなら失敗</returns>
 		public bool SaveImage(string fileName, int compressionRatio)
 		{
-			if (fileName.ToLowerInvariant().EndsWith(".bmp") ||
-				fileName.ToLowerInvariant().EndsWith(".jpg") || fileName.ToLowerInvariant().EndsWith(".jpeg") ||
-				fileName.ToLowerInvariant().EndsWith(".tif") || fileName.ToLowerInvariant().EndsWith(".tiff"))
+			string lowerName = fileName.ToLowerInvariant();
+			if (lowerName.EndsWith(".bmp") ||
+				lowerName.EndsWith(".jpg") || lowerName.EndsWith(".jpeg") ||
+				lowerName.EndsWith(".tif") || lowerName.EndsWith(".tiff"))
 			{
 				if (USI_SaveImageToFile(fileName, compressionRatio) != 0)
 					return true;
