@@ -15,7 +15,7 @@ Public Class Form1
     Private Sub Form1_Closed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Closed
         OBReadLibNet.Api.OBRClose()
         SystemLibNet.Api.SysTerminateWaitEvent()
-        ' A zero handle makes ReadBarode do nothing, so a read queued during closing prints
+        ' A zero handle makes ReadBarcode do nothing, so a read queued during closing prints
         ' nothing.
         iptHWND = IntPtr.Zero
         txtTextBox.Text = ""
@@ -26,7 +26,7 @@ Public Class Form1
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim iptr As Int32
-        ' This handle is passed to OBROpen, and ReadBarode treats a nonzero value as the scanner
+        ' This handle is passed to OBROpen, and ReadBarcode treats a nonzero value as the scanner
         ' being open.
         iptHWND = GetForegroundWindow()
         ' Only the OBROpen result is checked, and the other return values are overwritten unread.
@@ -59,8 +59,7 @@ Public Class Form1
     End Sub
     Public Delegate Sub ReadBarcodeData()
     ''' <summary>バーコードのデータを読み込んだときに呼び出される処理</summary>
-    Private Sub ReadBarode()
-        Dim iptr As Integer
+    Private Sub ReadBarcode()
         ' VB gives the upper bound here, so this array holds 1025 bytes.
         Dim cBuffer(1024) As Byte
         Dim bFetchCount As Integer
@@ -69,15 +68,14 @@ Public Class Form1
         Dim scanning As Byte
         Dim read As Byte
         If iptHWND <> System.IntPtr.Zero Then
-            iptr = OBReadLibNet.Api.OBRGetStatus(Length, scanning)
+            OBReadLibNet.Api.OBRGetStatus(Length, scanning)
             If Length <> 0 Then
                 'バーコードデータが入っている場合	
                 '成功
                 'バーコードデータセット
-                iptr = OBReadLibNet.Api.OBRGets(cBuffer, bFetchCount, read)
-                Dim encoding As System.Text.Encoding = System.Text.Encoding.GetEncoding("ascii")
+                OBReadLibNet.Api.OBRGets(cBuffer, bFetchCount, read)
                 ' ASCII turns any byte above 127 into "?".
-                txtTextBox.Text = encoding.GetString(cBuffer, 0, read)
+                txtTextBox.Text = System.Text.Encoding.ASCII.GetString(cBuffer, 0, read)
             End If
             ' When Length is 0, nothing was read, so nothing is printed.
             OBReadLibNet.Api.OBRClearBuff()
@@ -91,9 +89,9 @@ Public Class Form1
     Private Sub ReadThread()
         While (True)
             SystemLibNet.Api.SysWaitForEvent(System.IntPtr.Zero, "OBRScanningEvent", -1)
-            ' ReadBarode writes to the text boxes, so it must run on the UI thread. Invoke also
+            ' ReadBarcode writes to the text boxes, so it must run on the UI thread. Invoke also
             ' blocks this thread until printing ends, so scans are handled one at a time.
-            Me.Invoke(New ReadBarcodeData(AddressOf ReadBarode))
+            Me.Invoke(New ReadBarcodeData(AddressOf ReadBarcode))
         End While
     End Sub
 
