@@ -25,32 +25,32 @@ Public Class Form1
     End Sub
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim iptr As Int32
+        Dim result As Int32
         ' This handle is passed to OBROpen, and ReadBarcode treats a nonzero value as the scanner
         ' being open.
         iptHWND = GetForegroundWindow()
         ' Only the OBROpen result is checked, and the other return values are overwritten unread.
-        iptr = OBReadLibNet.Api.OBRLoadConfigFile()
-        iptr = OBReadLibNet.Api.OBRSetDefaultSymbology()
-        iptr = OBReadLibNet.Api.OBRSetScanningKey(259)
-        iptr = OBReadLibNet.Api.OBRSetScanningCode(131071)
-        iptr = OBReadLibNet.Api.OBRSetBuffType(0)
-        iptr = OBReadLibNet.Api.OBRSetScanningNotification(2, System.IntPtr.Zero)
-        iptr = OBReadLibNet.Api.OBROpen(iptHWND, 0)
+        result = OBReadLibNet.Api.OBRLoadConfigFile()
+        result = OBReadLibNet.Api.OBRSetDefaultSymbology()
+        result = OBReadLibNet.Api.OBRSetScanningKey(259)
+        result = OBReadLibNet.Api.OBRSetScanningCode(131071)
+        result = OBReadLibNet.Api.OBRSetBuffType(0)
+        result = OBReadLibNet.Api.OBRSetScanningNotification(2, System.IntPtr.Zero)
+        result = OBReadLibNet.Api.OBROpen(iptHWND, 0)
         ' Each failure returns before the thread starts, so thread stays Nothing and Form1_Closed
         ' skips Abort.
-        If iptr = -63727 Then
+        If result = -63727 Then
             MessageBox.Show("他のレーザーアプリケーションを終了させてください。", Me.Text)
             Return
-        ElseIf iptr = -63739 Then
+        ElseIf result = -63739 Then
             MessageBox.Show("トリガキーが使用されています。" + vbCrLf + "トリガキーを使用しているプログラムを終了してください。", Me.Text)
             Return
-        ElseIf iptr <> 0 Then
+        ElseIf result <> 0 Then
             MessageBox.Show("スキャナの接続に失敗しました。", Me.Text)
             Return
         End If
 
-        iptr = OBReadLibNet.Api.OBRClearBuff()
+        result = OBReadLibNet.Api.OBRClearBuff()
 
         '読み込みスレッド開始
         thread = New System.Threading.Thread(AddressOf ReadThread)
@@ -188,9 +188,9 @@ Public Class Form1
             End If
         Next
         'プリンタ印字をするにはデータを一度送信する必要がある
-        Dim s As System.Text.Encoding = System.Text.Encoding.ASCII
+        Dim ascii As System.Text.Encoding = System.Text.Encoding.ASCII
         Dim str As String = vbLf
-        Dim bytes As Byte() = s.GetBytes(str)
+        Dim bytes As Byte() = ascii.GetBytes(str)
 
         txtStatus.Text = "try to connect to printer..."
         'ポートオープン
@@ -227,7 +227,7 @@ Public Class Form1
         End If
         '文字列送信
         str = "BLUEFIELD TRADING   " & vbLf & Now.ToString & vbLf
-        bytes = s.GetBytes(str)
+        bytes = ascii.GetBytes(str)
         ' ASCII gives one byte per character, so Len(str) equals bytes.Length.
         If PortWrite(bytes, Len(str), hPort) = -1 Then
             txtStatus.Text = ""
@@ -235,14 +235,14 @@ Public Class Form1
         End If
         'バーコード出力
         str = Chr(29) & "k" & Chr(4) & cSendString & Chr(0) & vbLf
-        bytes = s.GetBytes(str)
+        bytes = ascii.GetBytes(str)
         If PortWrite(bytes, Len(str), hPort) = -1 Then
             txtStatus.Text = ""
             MessageBox.Show("BT Write Error3", "Error")
         End If
         'バーコードを文字列に変換
         str = "*" & cSendString & "*" & vbLf & vbLf & vbLf & vbLf
-        bytes = s.GetBytes(str)
+        bytes = ascii.GetBytes(str)
         If PortWrite(bytes, Len(str), hPort) = -1 Then
             txtStatus.Text = ""
             MessageBox.Show("BT Write Error4", "Error")

@@ -22,27 +22,27 @@ Public Class Form2
     End Sub
 
     Private Sub Form2_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim iptr As Int32
+        Dim result As Int32
         iptHWND = GetForegroundWindow()
-        iptr = OBReadLibNet.Api.OBRLoadConfigFile()
-        iptr = OBReadLibNet.Api.OBRSetDefaultSymbology()
-        iptr = OBReadLibNet.Api.OBRSetScanningKey(259)
-        iptr = OBReadLibNet.Api.OBRSetScanningCode(131071)
-        iptr = OBReadLibNet.Api.OBRSetBuffType(0)
-        iptr = OBReadLibNet.Api.OBRSetScanningNotification(2, System.IntPtr.Zero)
-        iptr = OBReadLibNet.Api.OBROpen(iptHWND, 0)
-        If iptr = -63727 Then
+        result = OBReadLibNet.Api.OBRLoadConfigFile()
+        result = OBReadLibNet.Api.OBRSetDefaultSymbology()
+        result = OBReadLibNet.Api.OBRSetScanningKey(259)
+        result = OBReadLibNet.Api.OBRSetScanningCode(131071)
+        result = OBReadLibNet.Api.OBRSetBuffType(0)
+        result = OBReadLibNet.Api.OBRSetScanningNotification(2, System.IntPtr.Zero)
+        result = OBReadLibNet.Api.OBROpen(iptHWND, 0)
+        If result = -63727 Then
             MessageBox.Show("他のレーザーアプリケーションを終了させてください。", Me.Text)
             Return
-        ElseIf iptr = -63739 Then
+        ElseIf result = -63739 Then
             MessageBox.Show("トリガキーが使用されています。" + vbCrLf + "トリガキーを使用しているプログラムを終了してください。", Me.Text)
             Return
-        ElseIf iptr <> 0 Then
+        ElseIf result <> 0 Then
             MessageBox.Show("スキャナの接続に失敗しました。", Me.Text)
             Return
         End If
 
-        iptr = OBReadLibNet.Api.OBRClearBuff()
+        result = OBReadLibNet.Api.OBRClearBuff()
 
         '読み込みスレッド開始
         thread = New System.Threading.Thread(AddressOf ReadThread)
