@@ -2145,7 +2145,7 @@ namespace Calib
                 Array.Copy(BitConverter.GetBytes(DeviceInfo.ProfileNumber), 0, ByteBuf, byteindex, Marshal.SizeOf(DeviceInfo.ProfileNumber));
                 byteindex = byteindex + Marshal.SizeOf(DeviceInfo.ProfileNumber);
 
-                for (i = 0; i < (int)(DeviceInfo.ProfileUUID.Length); i++)
+                for (i = 0; i < DeviceInfo.ProfileUUID.Length; i++)
                 {
                     Array.Copy(BitConverter.GetBytes(DeviceInfo.ProfileUUID[i]), 0, ByteBuf, byteindex, Marshal.SizeOf(DeviceInfo.ProfileUUID[0]));
                     byteindex = byteindex + Marshal.SizeOf(DeviceInfo.ProfileUUID[0]);
@@ -2191,7 +2191,7 @@ namespace Calib
                 DeviceInfo.ProfileNumber = BitConverter.ToInt32(ByteBuf, byteindex);
                 byteindex = byteindex + 4;
 
-                for (i = 0; i < (int)DeviceInfo.ProfileUUID.Length; i++)
+                for (i = 0; i < DeviceInfo.ProfileUUID.Length; i++)
                 {
                     DeviceInfo.ProfileUUID[i] = BitConverter.ToInt16(ByteBuf, byteindex);
                     byteindex = byteindex + 2;
@@ -2282,7 +2282,7 @@ namespace Calib
             public extern static int BTSetWakeOnStatus(int WakeOnStatus);
 
             [DllImport("BluetoothLib.dll")]
-            public extern static int BTGetDeviceHandle(ref int DeviceHandle, string bBTAddress);
+            public extern static int BTGetDeviceHandle(ref int DeviceHandle, string BTAddress);
 
             [DllImport("BluetoothLib.dll")]
             public extern static int BTGetLastError();
