@@ -593,8 +593,7 @@ namespace USICF
 		/// <returns>ターミネータ種別</returns>
 		public TerminatorType GetTerminator()
 		{
-			TerminatorType terminator = (TerminatorType) USI_GetTerminator();
-			return terminator;
+			return (TerminatorType) USI_GetTerminator();
 		}
 
 		/// <summary>
